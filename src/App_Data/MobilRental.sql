@@ -1,0 +1,13 @@
+CREATE TABLE Settings (MarketName text, PublicIP text, PortNumber text, SQLInstance text, SQLLogin text, SQLPassword text, AppExpiryDate date, LateFee numeric DEFAULT 0, QuickDailyVendorId int);
+INSERT INTO Settings (MarketName) VALUES ('MobilRental Market');
+CREATE TABLE Users (UserId serial PRIMARY KEY, UserName text, Password text);
+CREATE TABLE Devices (MACAddress text PRIMARY KEY, DeviceName text, CheckIn int, Payments int, QBR int, QOR int, BoothStatus int, OMRReports int);
+CREATE TABLE Vendors (Vendor_ID int PRIMARY KEY, FirstName text, LastName text, CompanyName text, Active int DEFAULT 1, Balance numeric(10,2) DEFAULT 0);
+CREATE TABLE Products (Vendor_ID int, Product_Name text);
+CREATE TABLE Parts (PartId int PRIMARY KEY, PartName text);
+CREATE TABLE Booths (BoothNumber text PRIMARY KEY, PartId int, Charge numeric(10,2), Latitude numeric, Longitude numeric);
+CREATE TABLE MarketDays (MarketDay date PRIMARY KEY);
+CREATE TABLE BoothRentals (Seq_ID serial PRIMARY KEY, Vendor_ID int, BoothNumber text, RentalDate date, Charge numeric(10,2), Status text, CheckInTime timestamp, DeviceId text, UserId int, PCName text);
+CREATE TABLE RentalCharges (RentalChargeId int PRIMARY KEY, Description text, Charge numeric(10,2));
+CREATE TABLE Payments (Seq_ID serial PRIMARY KEY, Vendor_ID int, VendorName text, Amount numeric(10,2), PaidMode text, InstrumentNo text, Reference text, RentalChargeId int, Quantity int, UserId int, DeviceId text, PaidOn timestamp);
+CREATE TABLE VendorNotes (Seq_ID serial PRIMARY KEY, Vendor_ID int, Notes text, UserName text, NoteDate timestamp);

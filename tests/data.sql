@@ -1,0 +1,10 @@
+UPDATE Settings SET LateFee = 5, QuickDailyVendorId = 99;
+INSERT INTO Users (UserName, Password) VALUES ('clerk', 'secret');
+INSERT INTO Devices VALUES ('AA:01', 'Handheld1', 1, 1, 0, 0, 1, 0);
+INSERT INTO Vendors VALUES (1, 'Ann', 'Baker', 'Fresh Bread', 1, -25), (2, 'Bob', 'Adams', 'Apple Farm', 0, 0), (3, 'Cid', 'Baxter', 'Cheese Co', 1, 10), (99, 'Daily', 'Walkin', 'Quick Daily', 1, 0);
+INSERT INTO Products VALUES (1, 'Bread'), (1, 'Bagels'), (2, 'Apples'), (3, 'Brie');
+INSERT INTO Parts VALUES (1, 'North'), (2, 'South');
+INSERT INTO Booths VALUES ('A1', 1, 20, 40.5, -73.9), ('A2', 1, 20, 40.6, -73.8), ('A3', 1, 20, 40.7, -73.7), ('A4', 1, 20, 40.8, -73.6), ('B1', 2, 15, 40.9, -73.5), ('B2', 2, 15, 41, -73.4);
+INSERT INTO MarketDays VALUES (CURRENT_DATE), (CURRENT_DATE + 7);
+INSERT INTO BoothRentals (Vendor_ID, BoothNumber, RentalDate, Charge, Status) VALUES (1, 'A1', CURRENT_DATE, 20, 'Booked'), (1, 'A2', CURRENT_DATE, 20, 'Booked'), (2, 'A3', CURRENT_DATE, 20, 'Booked'), (3, 'B1', CURRENT_DATE, 15, 'Booked'), (3, 'B2', CURRENT_DATE, 15, 'Booked'), (3, 'B1', CURRENT_DATE + 7, 15, 'Booked');
+INSERT INTO RentalCharges VALUES (1, 'Table', 5), (2, 'Chair', 2);
