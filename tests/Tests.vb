@@ -50,6 +50,8 @@ Module Tests
         Check(S.Booth_Status(Day, "1"), "A1;Absent;1|A2;Available;|A3;Checked In;2|A4;Available;")
 
         Check(S.GetVendorDue("1"), "Active:A1:$25.00:$5.00:$30.00:True")
+        clsGeneral.Execute("UPDATE Settings SET LateFee = 0")
+        Check(S.GetVendorDue("1"), "Active:A1:$25.00:$0.00:$25.00:False")
 
         Check(S.PaymentsDue(), "1;Ann;Baker;Fresh Bread;-25.00")
         Dim Receipt = S.MakeCashPayments("1", "Ann Baker", "25", 1, "", "1", "AA:01")
