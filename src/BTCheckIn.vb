@@ -207,6 +207,7 @@ Public Class BTCheckIn
             End If
 
         Catch ex As Exception
+            clsGeneral.LogEntry("VENDOR DUE: " & Vendor_ID & " " & ex.Message, appSettings("LogFile") & "MobilRental Log\MRA_GENERAL_" & Format(Now, "MMM").ToUpper & ".txt")
             VonvenDueResult = "User inconvenience regretted !"
         End Try
         Rtnval = VonvenDueResult
