@@ -171,7 +171,7 @@ Public Class BTCheckIn
     <WebMethod()>
     Public Function GetVendorDue(ByVal Vendor_ID As String) As String
         Dim Rtnval As String
-        Dim VonvenDueResult As String = String.Empty
+        Dim VendorDueResult As String = String.Empty
         Dim VendorDue As String = String.Empty
         Dim Vendor_Active As String = String.Empty
         Dim BoothResult As String = String.Empty
@@ -191,7 +191,7 @@ Public Class BTCheckIn
 
             VendorDue = ClsVendors.GetVendorBalanceDue(Vendor_ID)
             If VendorDue = "False" Or IsNothing(VendorDue) = True Then
-                VonvenDueResult = "There are no Vendor in database by this ID"
+                VendorDueResult = "There are no Vendor in database by this ID"
             Else
                 VendorDue = CDbl(VendorDue) * (-1)
                 Dim IsLateFeeApplicable As Boolean = ClsVendors.IsLateFeeApplicable()
@@ -202,15 +202,15 @@ Public Class BTCheckIn
                 Else
                     LateFeeDue = "0.00"
                 End If
-                VonvenDueResult = Vendor_Active + ":" + BoothResult + ":" + FormatCurrency(VendorDue, 2, TriState.UseDefault, TriState.True, TriState.UseDefault) + ":" + FormatCurrency(LateFeeDue, 2, TriState.True, TriState.UseDefault, TriState.UseDefault) +
+                VendorDueResult = Vendor_Active + ":" + BoothResult + ":" + FormatCurrency(VendorDue, 2, TriState.UseDefault, TriState.True, TriState.UseDefault) + ":" + FormatCurrency(LateFeeDue, 2, TriState.True, TriState.UseDefault, TriState.UseDefault) +
                                     ":" + FormatCurrency(Val(VendorDue) + Val(LateFeeDue), 2, TriState.UseDefault, TriState.True, TriState.UseDefault) + ":" + CStr(IsLateFeeApplicable)
             End If
 
         Catch ex As Exception
             clsGeneral.LogEntry("VENDOR DUE: " & Vendor_ID & " " & ex.Message, appSettings("LogFile") & "MobilRental Log\MRA_GENERAL_" & Format(Now, "MMM").ToUpper & ".txt")
-            VonvenDueResult = "User inconvenience regretted !"
+            VendorDueResult = "User inconvenience regretted !"
         End Try
-        Rtnval = VonvenDueResult
+        Rtnval = VendorDueResult
         Return Rtnval
     End Function
 
