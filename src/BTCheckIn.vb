@@ -24,7 +24,7 @@ Public Class BTCheckIn
 
     <WebMethod()>
     Public Function ValidateLogin(ByVal UserName As String, ByVal Password As String, ByVal DeviceId As String) As String
-        Dim xx_Validation_Rtnval As String = String.Empty
+        Dim Validation_Rtnval As String = String.Empty
         Dim DeviceRtnValue As String = String.Empty
         Dim DeviceAccess As String = String.Empty
         Dim LogFileName As String = String.Empty
@@ -41,15 +41,15 @@ Public Class BTCheckIn
             clsGeneral.LogEntry("LOGIN: Unregistered device login attempt.", appSettings("LogFile") & LogFileName)
             Return DeviceRtnValue
         End If
-        xx_Validation_Rtnval = clsGeneral.ValidateUserLogin(UserName, Password, DeviceId)
-        If (xx_Validation_Rtnval = "0") Then
+        Validation_Rtnval = clsGeneral.ValidateUserLogin(UserName, Password, DeviceId)
+        If (Validation_Rtnval = "0") Then
             LogFileName = "MobilRental Log\MRA_" & DeviceRtnValue & "_" & Format(Now, "MMM").ToUpper & ".txt"
             clsGeneral.LogEntry("LOGIN: " & UserName.ToUpper & " Login failed. Invalid user credentials.", appSettings("LogFile") & LogFileName)
             Return "0"
         Else
             LogFileName = "MobilRental Log\MRA_" & DeviceRtnValue & "_" & Format(Now, "MMM").ToUpper & ".txt"
             clsGeneral.LogEntry("LOGIN: " & UserName & " successfully logged in. Device: " & DeviceRtnValue, appSettings("LogFile") & LogFileName)
-            Return xx_Validation_Rtnval & ";" & DeviceRtnValue & ";" & DeviceAccess
+            Return Validation_Rtnval & ";" & DeviceRtnValue & ";" & DeviceAccess
         End If
     End Function
 
