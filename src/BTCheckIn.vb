@@ -283,7 +283,6 @@ Public Class BTCheckIn
         ElseIf ReCheckBooth = "1" Then
             Rtnval = clsQuickBoothRental.Save_QBOR(VendorId, VendorName, RentalDate, PCName, UserId, BoothNumber, BoothCharge, RentalChargeId, Quantity,
                                         ItemCharge, ModeOfPayment, ChequeNumber, Reference)
-            Rtnval = Rtnval
         End If
         Return Rtnval
     End Function
